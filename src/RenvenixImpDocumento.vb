@@ -97,7 +97,7 @@ Public Class RenvenixImpDocumento
 
     End Function
 
-    Public Shadows Sub Imprimir(ByVal Cadena As String, _
+    Public Overloads Sub Imprimir(ByVal Cadena As String, _
                                 ByVal Fila As Integer, _
                                 ByVal Col As Integer, _
                                 ByVal LetTam As TIPO_LETRA)
