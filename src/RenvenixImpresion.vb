@@ -57,8 +57,8 @@ Public Class RenvenixImpresion
         If SaltoLinea Then
             Cadena &= vbCrLf
         End If
-        Dim bDatos() As Byte = Text.Encoding.Latin1.GetBytes(Cadena)
-        If Not WritePrinter(nImpresora, bDatos, bDatos.Length, nEscritos) Then
+        Dim Datos() As Byte = Text.Encoding.Latin1.GetBytes(Cadena)
+        If Not WritePrinter(nImpresora, Datos, Datos.Length, nEscritos) Then
             Throw New Exception("No se pudo escribir en la impresora")
         End If
 
