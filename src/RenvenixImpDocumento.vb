@@ -152,7 +152,7 @@ Public Class RenvenixImpDocumento
         ' A row above the current one starts a new page with a form feed, and counting restarts
         ' from row 0.
         If nFilaAnt > Fila Then
-            ImpFila = Chr(12)
+            ImpFila = vbFormFeed
             nFilaAnt = 0
             nColAnt = 0
         End If

@@ -83,7 +83,7 @@ Public Class RenvenixImpresion
     End Sub
 
     Public Sub SaltoPagina()
-        Imprimir(Chr(12), False)
+        Imprimir(vbFormFeed, False)
     End Sub
 
     Public Sub Finalizar()
