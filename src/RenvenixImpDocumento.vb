@@ -180,7 +180,6 @@ Public Class RenvenixImpDocumento
 
     Private Function EsComando(ByVal cCampo As String, ByVal Fila As Integer) _
             As Boolean
-        Dim cImp As String
         ' Only 7-character strings starting with "$" are commands. An unlisted one still returns
         ' True and prints nothing.
         If (Len(cCampo) <> 7) Or (Left(cCampo, 1) <> "$") Then
@@ -220,8 +219,7 @@ Public Class RenvenixImpDocumento
 
 
                     Case "$SALLIN"
-                        cImp = ImpFila(Fila)
-                        Imprimir(cImp, False)
+                        Imprimir(ImpFila(Fila), False)
 
                     Case "$INIIMP"
 
