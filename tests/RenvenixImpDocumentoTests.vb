@@ -40,7 +40,7 @@ Public Class RenvenixImpDocumentoTests
 
         Assert.Equal(E & "!" & ChrW(0) & vbLf & vbLf & vbCr & "  AÑ" & E & "!" & ChrW(32) & "   C" & _
                      E & "!" & ChrW(1) & "D" & E & "!" & ChrW(0) & vbLf & vbLf & vbCr & " E" & _
-                     E & "!" & ChrW(0) & ChrW(12) & vbLf & vbCr & "F", Impreso())
+                     E & "!" & ChrW(0) & vbFormFeed & vbLf & vbCr & "F", Impreso())
     End Sub
 
     <Fact>
@@ -63,7 +63,7 @@ Public Class RenvenixImpDocumentoTests
         Next
 
         Assert.Equal(E & "c0" & ChrW(2) & E & "c0" & ChrW(1) & E & "c0" & ChrW(3) & E & "c0" & ChrW(4) & _
-                     E & "i" & E & "{1" & E & "@" & vbCrLf & vbLf & vbLf & vbCr & ChrW(12) & _
+                     E & "i" & E & "{1" & E & "@" & vbCrLf & vbLf & vbLf & vbCr & vbFormFeed & _
                      E & "!" & ChrW(0) & vbLf & vbLf & vbCr & "$ABCDE", Impreso())
     End Sub
 
